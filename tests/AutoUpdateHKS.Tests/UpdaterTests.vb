@@ -171,8 +171,12 @@ Public Class UpdaterTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' 启动程序，只用一个 CPU：程序在下载线程中直接更新窗体（CheckForIllegalCrossThreadCalls = False），
+    ''' Mono 的 libgdiplus 在两个线程同时绘制时偶尔会出错甚至崩溃，只用一个 CPU 时就很少发生。
+    ''' </summary>
     Private Sub StartUpdater()
-        updater = Process.Start(New ProcessStartInfo("mono", "AutoUpdateHKS.exe") With {.WorkingDirectory = app, .UseShellExecute = False})
+        updater = Process.Start(New ProcessStartInfo("taskset", "-c 0 mono AutoUpdateHKS.exe") With {.WorkingDirectory = app, .UseShellExecute = False})
     End Sub
 
     Private Sub AssertExited()
