@@ -17,8 +17,6 @@ Namespace My.Resources
 
         Private resourceMan As Global.System.Resources.ResourceManager
 
-        Private resourceCulture As Global.System.Globalization.CultureInfo
-
         '''<summary>
         '''  返回此类使用的缓存的 ResourceManager 实例。
         '''</summary>
@@ -33,35 +31,35 @@ Namespace My.Resources
 
         Friend ReadOnly Property Back() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("Back", resourceCulture)
+                Dim obj As Object = ResourceManager.GetObject("Back")
                 Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
         Friend ReadOnly Property _error() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("error", resourceCulture)
+                Dim obj As Object = ResourceManager.GetObject("error")
                 Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
         Friend ReadOnly Property Link() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("Link", resourceCulture)
+                Dim obj As Object = ResourceManager.GetObject("Link")
                 Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
         Friend ReadOnly Property Logo() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("Logo", resourceCulture)
+                Dim obj As Object = ResourceManager.GetObject("Logo")
                 Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
 
         Friend ReadOnly Property Ready() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("Ready", resourceCulture)
+                Dim obj As Object = ResourceManager.GetObject("Ready")
                 Return CType(obj, System.Drawing.Bitmap)
             End Get
         End Property
