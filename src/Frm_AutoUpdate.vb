@@ -269,10 +269,10 @@ Public Class Frm_AutoUpdate
                     newVersinfo = UPdateDataSet.Tables("file").Rows(i)("version") '更新列表文件中存在的“文件”的最新版本号
                     If Not IsStringNull(newVersinfo) Then
                         oldVersinfo = Getcurversion(Application.StartupPath & "\" & UPdateDataSet.Tables("file").Rows(i)("target")) '从旧版文件中得到该文件版本号
-                        '记录版本号的字符串值替换成数字以进行比较，如:2.1.4=214   2.3=23,所以版本号比较时                          参数一必须大于参数二，否则为 False
-                        Dim tmp_OldVersinfo As Integer = Replace(newVersinfo, ".", "", 1, -1, CompareMethod.Binary) '将新版本的文本型数值转为整型（更新文件的版本号）
-                        Dim tmp_NewVersinfo As Integer = 0
-                        If Not IsStringNull(oldVersinfo) Then tmp_NewVersinfo = Replace(oldVersinfo, ".", "", 1, -1, CompareMethod.Binary) '将所旧版本的文本型数值转为整型（主程序中的版本号）
+                        '记录版本号的字符串值转为 Version 以逐段比较，如:2.1.4 < 2.3 < 2.10
+                        Dim tmp_OldVersinfo As Version = New Version(newVersinfo) '将新版本的文本转为版本号（更新文件的版本号）
+                        Dim tmp_NewVersinfo As Version = New Version(0, 0)
+                        If Not IsStringNull(oldVersinfo) Then tmp_NewVersinfo = New Version(oldVersinfo) '将所旧版本的文本转为版本号（主程序中的版本号）
 
                         If tmp_NewVersinfo >= tmp_OldVersinfo Then '新旧版本相同时，不更新
                             UPdateDataSet.Tables("file").Rows(i).Delete() '新旧相同，不更新

@@ -102,13 +102,15 @@ Public Class UpdaterTests
     Public Sub HigherVersionUpdatesLowerDoesNotAndMissingStartupAppIsReported()
         Dim exe As Byte() = File.ReadAllBytes(Path.Combine(app, "JYHKS.exe"))
         File.WriteAllBytes(Path.Combine(app, "Old.exe"), exe)
-        StartServer(Row("JYHKS.exe", "v2", "1.0.0.1", "", "Missing.exe"), Row("Old.exe", "v0", "0.9.0.0", "", "Missing.exe"))
+        File.WriteAllBytes(Path.Combine(app, "New.exe"), exe)
+        StartServer(Row("JYHKS.exe", "v2", "1.0.0.1", "", "Missing.exe"), Row("Old.exe", "v0", "0.9.0.0", "", "Missing.exe"), Row("New.exe", "v1.1", "1.1", "", "Missing.exe"))
         StartUpdater()
         Answer("Return")
         Answer("Return")
         AssertExited()
-        Assert.Equal({"UpdateList.xml", "JYHKS.exe"}, requests)
+        Assert.Equal({"UpdateList.xml", "JYHKS.exe", "New.exe"}, requests)
         Assert.Equal("v2", File.ReadAllText(Path.Combine(app, "JYHKS.exe")))
+        Assert.Equal("v1.1", File.ReadAllText(Path.Combine(app, "New.exe")))
         Assert.Equal(exe, File.ReadAllBytes(Path.Combine(app, "Old.exe")))
     End Sub
 
