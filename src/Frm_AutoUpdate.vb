@@ -18,6 +18,7 @@ Public Class Frm_AutoUpdate
     Dim tmp_CurrDownCompleteByte As Long '用于缓存完成下载文件的字节数
     Dim isExitThread As Boolean = False '是否强制退出线程
     Dim strStartupAppName As String '解析xml得到，是升级文件的主程序文件名。
+    Dim DownloadError As Exception '下载文件失败的原因
 
     ''' <summary>
     ''' 连接服务器，获取更新列表（服务器版本是否高于主程序版本）
@@ -192,6 +193,7 @@ Public Class Frm_AutoUpdate
 
                 While isContinueDownNextFile = False '当前文件下载未完成前，一直循环下载(利用该代码，可以在下载完成后，webClient_DownloadFileCompleted回调函数中，设置isContinueDownNextFile的值为true，以便跳出循环)
                 End While
+                If DownloadError IsNot Nothing Then Throw DownloadError '下载失败，不再更新文件
             Next
 
             lblPercent_Curr.Text = "100%"
@@ -594,6 +596,7 @@ Public Class Frm_AutoUpdate
     ''' <remarks></remarks>
     Private Sub webClient_DownloadFileCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs)
         Try
+            If Not e.Cancelled Then DownloadError = e.Error '记录下载失败的原因（取消时由 isExitThread 处理）
             totalDownCompleteByte += tmp_CurrDownCompleteByte '将前一个文件已经下载的文件字节数加入到总字节数
             tmp_CurrDownCompleteByte = 0 '清空缓冲字节数
             With ProgressCdownload

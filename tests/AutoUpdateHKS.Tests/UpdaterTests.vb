@@ -115,6 +115,21 @@ Public Class UpdaterTests
     End Sub
 
     <Fact>
+    Public Sub FailedDownloadIsReportedAndKeepsTheInstalledFile()
+        AppFile("data.txt", "old", New Date(2020, 1, 1))
+        StartServer(Row("data.txt", "data 2", "", "2026-01-01 00:00:00"))
+        File.Delete(Path.Combine(server, "data.txt"))
+        StartUpdater()
+        Answer("Return")
+        Answer("Return")
+        Press("取消(&Q)", "mousemove --window {0} 5 5 click 1")
+        Answer("Return")
+        AssertExited()
+        Assert.Equal("old", File.ReadAllText(Path.Combine(app, "data.txt")))
+        Assert.False(File.Exists(Path.Combine(app, "JYHKS.log")))
+    End Sub
+
+    <Fact>
     Public Sub TargetOutsideTheProgramFolderIsRefused()
         StartServer(Row("..\outside.txt", "outside", "", "2026-01-01 00:00:00", filename:="outside.txt"))
         StartUpdater()
@@ -164,8 +179,12 @@ Public Class UpdaterTests
                     requests.Add(name)
                 End SyncLock
                 hold.Wait()
-                Dim data As Byte() = File.ReadAllBytes(Path.Combine(server, name))
-                context.Response.OutputStream.Write(data, 0, data.Length)
+                If File.Exists(Path.Combine(server, name)) Then
+                    Dim data As Byte() = File.ReadAllBytes(Path.Combine(server, name))
+                    context.Response.OutputStream.Write(data, 0, data.Length)
+                Else
+                    context.Response.StatusCode = 404
+                End If
                 context.Response.Close()
             Loop
         Catch ex As Exception
