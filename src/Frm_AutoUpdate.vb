@@ -370,6 +370,7 @@ Public Class Frm_AutoUpdate
             Next
         Catch ex As Exception
             MsgBox("升级到新版本失败，可能应用程序未关闭...", 48, "系统提示")
+            Throw '升级失败，不再删除临时文件和启动应用程序
         End Try
     End Sub
 

@@ -130,6 +130,22 @@ Public Class UpdaterTests
     End Sub
 
     <Fact>
+    Public Sub FailedCopyIsReportedAndDoesNotStartTheMainProgram()
+        StartServer(Row("docs\new.txt", "new", "", "", filename:="new.txt"))
+        Directory.CreateDirectory(Path.Combine(server, "docs"))
+        File.Move(Path.Combine(server, "new.txt"), Path.Combine(server, "docs", "new.txt"))
+        StartUpdater()
+        Answer("Return")
+        Answer("Return")
+        Answer("Return")
+        Press("取消(&Q)", "mousemove --window {0} 5 5 click 1")
+        Answer("Return")
+        AssertExited()
+        Assert.Equal({"UpdateList.xml", "docs/new.txt"}, requests)
+        Assert.False(File.Exists(Path.Combine(app, "JYHKS.log")))
+    End Sub
+
+    <Fact>
     Public Sub TargetOutsideTheProgramFolderIsRefused()
         StartServer(Row("..\outside.txt", "outside", "", "2026-01-01 00:00:00", filename:="outside.txt"))
         StartUpdater()
