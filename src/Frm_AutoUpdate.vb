@@ -174,6 +174,8 @@ Public Class Frm_AutoUpdate
                     MyWebClient.CancelAsync() '关闭当前正在进行的下载
                 End If
 
+                RemoveHandler MyWebClient.DownloadProgressChanged, AddressOf webClient_DownloadProgressChanged '先去掉上一个文件添加的事件，以免重复执行
+                RemoveHandler MyWebClient.DownloadFileCompleted, AddressOf webClient_DownloadFileCompleted
                 AddHandler MyWebClient.DownloadProgressChanged, New DownloadProgressChangedEventHandler(AddressOf webClient_DownloadProgressChanged) '覆盖ProgressChangedEventHandler事件
                 AddHandler MyWebClient.DownloadFileCompleted, New System.ComponentModel.AsyncCompletedEventHandler(AddressOf webClient_DownloadFileCompleted) '覆盖DownloadFileCompleted事件
                 lblCurrDownFile.Text = "当前下载文件：" & UPdateDataSet.Tables("file").Rows(i)("filename") '设置当前下载文件
