@@ -274,11 +274,11 @@ Public Class Frm_AutoUpdate
                     If Not IsStringNull(newVersinfo) Then
                         oldVersinfo = Getcurversion(Application.StartupPath & "\" & UPdateDataSet.Tables("file").Rows(i)("target")) '从旧版文件中得到该文件版本号
                         '记录版本号的字符串值转为 Version 以逐段比较，如:2.1.4 < 2.3 < 2.10
-                        Dim tmp_OldVersinfo As Version = New Version(newVersinfo) '将新版本的文本转为版本号（更新文件的版本号）
-                        Dim tmp_NewVersinfo As Version = New Version(0, 0)
-                        If Not IsStringNull(oldVersinfo) Then tmp_NewVersinfo = New Version(oldVersinfo) '将所旧版本的文本转为版本号（主程序中的版本号）
+                        Dim tmp_NewVersinfo As Version = New Version(newVersinfo) '将新版本的文本转为版本号（更新文件的版本号）
+                        Dim tmp_OldVersinfo As Version = New Version(0, 0)
+                        If Not IsStringNull(oldVersinfo) Then tmp_OldVersinfo = New Version(oldVersinfo) '将所旧版本的文本转为版本号（主程序中的版本号）
 
-                        If tmp_NewVersinfo >= tmp_OldVersinfo Then '新旧版本相同时，不更新
+                        If tmp_OldVersinfo >= tmp_NewVersinfo Then '新旧版本相同时，不更新
                             UPdateDataSet.Tables("file").Rows(i).Delete() '新旧相同，不更新
                             ChkUpdateMethod() '重新检查
                             Exit Sub
@@ -286,9 +286,9 @@ Public Class Frm_AutoUpdate
                     Else
                         Dim NeedCheckFile As String = Application.StartupPath & "\" & UPdateDataSet.Tables("file").Rows(i)("target")
 
-                        Dim lastwritetimeBYnewfile As DateTime = File.GetLastWriteTime(NeedCheckFile) '主程序目录中的
-                        Dim targettimeBYoldfile As DateTime = UPdateDataSet.Tables("file").Rows(i)("lastmodifydate") '加密小文件updatelist.xml中的
-                        If lastwritetimeBYnewfile >= targettimeBYoldfile Then
+                        Dim lastwritetimeBYoldfile As DateTime = File.GetLastWriteTime(NeedCheckFile) '主程序目录中的
+                        Dim targettimeBYnewfile As DateTime = UPdateDataSet.Tables("file").Rows(i)("lastmodifydate") '加密小文件updatelist.xml中的
+                        If lastwritetimeBYoldfile >= targettimeBYnewfile Then
                             UPdateDataSet.Tables("file").Rows(i).Delete() '新旧相同，不更新
                             ChkUpdateMethod() '重新检查
                             Exit Sub
