@@ -1,7 +1,5 @@
 Imports System.IO
-Imports System.Xml
 Imports System.Net
-Imports System.Net.Sockets
 
 Public Class Frm_AutoUpdate
     Dim isCloseThisForm As Boolean = False
@@ -330,8 +328,7 @@ Public Class Frm_AutoUpdate
             If Not File.Exists(filepath) Then
                 Return "" '文件不存在
             End If
-            Dim Tmpversioninfo As String = FileVersionInfo.GetVersionInfo(filepath).FileVersion.ToString
-            Return Tmpversioninfo
+            Return FileVersionInfo.GetVersionInfo(filepath).FileVersion.ToString
         Catch ex As Exception
             Return ""
         End Try
@@ -418,8 +415,7 @@ Public Class Frm_AutoUpdate
     ''' <remarks></remarks>
     Default Public ReadOnly Property dirChildFiles(ByVal str_path As String) As Array
         Get
-            Dim tmpGetfiles() As String = Directory.GetFiles(str_path)
-            Return tmpGetfiles
+            Return Directory.GetFiles(str_path)
         End Get
     End Property
 
@@ -435,7 +431,7 @@ Public Class Frm_AutoUpdate
             If Not File.Exists(tempstartupexe) Then
                 MsgBox("更新升级成功，但应用程序不存在了，未能启动应用程序，请手动启动...", 48, "系统提示")
             Else
-                Dim sl As Process = Process.Start(tempstartupexe) '启动应用程序
+                Process.Start(tempstartupexe) '启动应用程序
             End If
 
             Call exitApp() '升级完成，退出程序
@@ -452,7 +448,6 @@ Public Class Frm_AutoUpdate
     Private Sub getServerURL()
         Try
             Dim updateurlxml As String = Application.StartupPath & "\ServerUrl.xml"
-            Dim xmlDoc As XmlDocument = New XmlDocument()
 
             Dim xml As XmlFiles = New XmlFiles(updateurlxml) '实例化解析缓存xml类
 
