@@ -33,7 +33,7 @@ Public Class Frm_AutoUpdate
         Catch ex As Exception
             picFlag.Image = My.Resources._error
             LblStatus.Text = "检查可更新版本失败..." '服务器连接失败或不存在
-            MsgBox("您目前的版本已经是最新版或没有可更新文件，不需要更新升级！", 48, "系统提示")
+            MsgBox("您目前的版本已经是最新版或没有可更新文件，不需要更新升级！", MsgBoxStyle.Exclamation, "系统提示")
             exitApp() '退出
         End Try
     End Sub
@@ -80,7 +80,7 @@ Public Class Frm_AutoUpdate
                 Exit Sub
             End If
             If UPdateDataSet.Tables("file").Rows.Count = 0 Then
-                MsgBox("您目前的版本已经是最新版，不需要更新升级！", 48, "系统提示") '没有需要更新的文件
+                MsgBox("您目前的版本已经是最新版，不需要更新升级！", MsgBoxStyle.Exclamation, "系统提示") '没有需要更新的文件
                 exitApp() '退出程序
                 Exit Sub
             End If
@@ -104,12 +104,12 @@ Public Class Frm_AutoUpdate
     Private Sub DownFiles()
         Try
             If My.Computer.Network.IsAvailable = False Then
-                MsgBox("您电脑目前没有联网，无法更新升级，请稍后再试！", 48, "持家系统提示")
+                MsgBox("您电脑目前没有联网，无法更新升级，请稍后再试！", MsgBoxStyle.Exclamation, "持家系统提示")
                 exitApp() '退出程序
                 Exit Sub
             End If
 
-            If MsgBox("确定要现在进行应用程序更新升级吗？", 48 + 4, "系统提示") = vbNo Then
+            If MsgBox("确定要现在进行应用程序更新升级吗？", MsgBoxStyle.Exclamation Or MsgBoxStyle.YesNo, "系统提示") = vbNo Then
                 exitApp() '用户点击了“否”，退出程序
                 Exit Sub
             End If
@@ -223,7 +223,7 @@ Public Class Frm_AutoUpdate
             LblStatus.Text = "正在启动应用程序..."
             Startexe() '启动应用程序
         Catch ex As Exception
-            MsgBox("系统无法完成该操作，原因是：" & vbCrLf & ex.Message, 48, "系统提示")
+            MsgBox("系统无法完成该操作，原因是：" & vbCrLf & ex.Message, MsgBoxStyle.Exclamation, "系统提示")
             picFlag.Image = My.Resources._error
             LblStatus.Text = "下载更新文件失败..." '系统磁盘空间不够或未联网
         End Try
@@ -246,7 +246,7 @@ Public Class Frm_AutoUpdate
                 Alldownloadbyte += UPdateDataSet.Tables("file").Rows(i)("filelength") '累加更新文件的总字节
             Next
         Catch ex As Exception
-            MsgBox("系统无法完成该操作，原因是：" & vbCrLf & ex.Message, 48, "系统提示")
+            MsgBox("系统无法完成该操作，原因是：" & vbCrLf & ex.Message, MsgBoxStyle.Exclamation, "系统提示")
         End Try
     End Sub
 
@@ -295,7 +295,7 @@ Public Class Frm_AutoUpdate
                 End If
             Next
         Catch ex As Exception
-            MsgBox("系统无法完成该操作，原因是：" & vbCrLf & ex.Message, 48, "系统提示")
+            MsgBox("系统无法完成该操作，原因是：" & vbCrLf & ex.Message, MsgBoxStyle.Exclamation, "系统提示")
             picFlag.Image = My.Resources._error
             LblStatus.Text = "升级失败，无法分析更新版本..." '升级的版本和原版不一样
         End Try
@@ -368,7 +368,7 @@ Public Class Frm_AutoUpdate
                 File.Copy(newfile, oldfile, True) '更新文件
             Next
         Catch ex As Exception
-            MsgBox("升级到新版本失败，可能应用程序未关闭...", 48, "系统提示")
+            MsgBox("升级到新版本失败，可能应用程序未关闭...", MsgBoxStyle.Exclamation, "系统提示")
             Throw '升级失败，不再删除临时文件和启动应用程序
         End Try
     End Sub
@@ -385,7 +385,7 @@ Public Class Frm_AutoUpdate
                 Directory.Delete(Tempfolder)
             End If
         Catch ex As Exception
-            MsgBox("系统无法完成该操作，原因是：" & vbCrLf & ex.Message, 48, "系统提示")
+            MsgBox("系统无法完成该操作，原因是：" & vbCrLf & ex.Message, MsgBoxStyle.Exclamation, "系统提示")
         End Try
     End Sub
 
@@ -402,7 +402,7 @@ Public Class Frm_AutoUpdate
                 End If
             Next
         Catch ex As Exception
-            MsgBox("系统无法完成该操作，原因是：" & vbCrLf & ex.Message, 48, "系统提示")
+            MsgBox("系统无法完成该操作，原因是：" & vbCrLf & ex.Message, MsgBoxStyle.Exclamation, "系统提示")
         End Try
     End Sub
 
@@ -429,14 +429,14 @@ Public Class Frm_AutoUpdate
             If Not IsStringNull(strStartupAppName) Then tmpStartupAppName = strStartupAppName '如果不为空，则赋值
             Dim tempstartupexe As String = CombineWithinFolder(Application.StartupPath, tmpStartupAppName) '执行应用程序exe文件
             If Not File.Exists(tempstartupexe) Then
-                MsgBox("更新升级成功，但应用程序不存在了，未能启动应用程序，请手动启动...", 48, "系统提示")
+                MsgBox("更新升级成功，但应用程序不存在了，未能启动应用程序，请手动启动...", MsgBoxStyle.Exclamation, "系统提示")
             Else
                 Process.Start(tempstartupexe) '启动应用程序
             End If
 
             Call exitApp() '升级完成，退出程序
         Catch ex As Exception
-            MsgBox("更新升级成功，但未能启动应用程序，请手动启动...", 48, "系统提示")
+            MsgBox("更新升级成功，但未能启动应用程序，请手动启动...", MsgBoxStyle.Exclamation, "系统提示")
         End Try
     End Sub
 
@@ -456,7 +456,7 @@ Public Class Frm_AutoUpdate
 
             xml = Nothing
         Catch ex As Exception
-            MsgBox("系统无法完成该操作，原因是：" & vbCrLf & ex.Message, 48, "系统提示")
+            MsgBox("系统无法完成该操作，原因是：" & vbCrLf & ex.Message, MsgBoxStyle.Exclamation, "系统提示")
         End Try
     End Sub
 
@@ -471,7 +471,7 @@ Public Class Frm_AutoUpdate
             DelTmpFiles() ' 删除临时文件夹
             Me.Close() '退出应用程序
         Catch ex As Exception
-            MsgBox("系统无法完成该操作，原因是：" & vbCrLf & ex.Message, 48, "系统提示")
+            MsgBox("系统无法完成该操作，原因是：" & vbCrLf & ex.Message, MsgBoxStyle.Exclamation, "系统提示")
         End Try
     End Sub
 
@@ -529,7 +529,7 @@ Public Class Frm_AutoUpdate
             If IsStringNull(strURL) Then Exit Sub
             Process.Start(strURL)
         Catch ex As Exception
-            MsgBox("系统无法完成该操作，原因是：" & vbCrLf & ex.Message, 48, "系统提示")
+            MsgBox("系统无法完成该操作，原因是：" & vbCrLf & ex.Message, MsgBoxStyle.Exclamation, "系统提示")
         End Try
     End Sub
 
@@ -582,7 +582,7 @@ Public Class Frm_AutoUpdate
 
             tmp_CurrDownCompleteByte = completeCount '缓存完成下载文件的字节数
         Catch ex As Exception
-            MsgBox("系统无法完成该操作，原因是：" & vbCrLf & ex.Message, 48, "持家系统提示")
+            MsgBox("系统无法完成该操作，原因是：" & vbCrLf & ex.Message, MsgBoxStyle.Exclamation, "持家系统提示")
         End Try
     End Sub
 
@@ -602,7 +602,7 @@ Public Class Frm_AutoUpdate
             End With
             isContinueDownNextFile = True '设置可以继续循环下载其他文件
         Catch ex As Exception
-            MsgBox("系统无法完成该操作，原因是：" & vbCrLf & ex.Message, 48, "持家系统提示")
+            MsgBox("系统无法完成该操作，原因是：" & vbCrLf & ex.Message, MsgBoxStyle.Exclamation, "持家系统提示")
         End Try
     End Sub
 
@@ -613,7 +613,7 @@ Public Class Frm_AutoUpdate
                 Exit Sub
             End If
         Catch ex As Exception
-            MsgBox("系统无法完成该操作，原因是：" & vbCrLf & ex.Message, 48, "系统提示")
+            MsgBox("系统无法完成该操作，原因是：" & vbCrLf & ex.Message, MsgBoxStyle.Exclamation, "系统提示")
         End Try
     End Sub
 
@@ -622,7 +622,7 @@ Public Class Frm_AutoUpdate
         Try
             Me.Dispose() '程序退出时，释放窗体资源
         Catch ex As Exception
-            MsgBox("系统无法完成该操作，原因是：" & vbCrLf & ex.Message, 48, "系统提示")
+            MsgBox("系统无法完成该操作，原因是：" & vbCrLf & ex.Message, MsgBoxStyle.Exclamation, "系统提示")
         End Try
     End Sub
 
@@ -634,14 +634,14 @@ Public Class Frm_AutoUpdate
     ''' <remarks></remarks>
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
         Try
-            If MsgBox("您确定要取消更新升级吗？", 48 + 4, "系统提示") = vbNo Then
+            If MsgBox("您确定要取消更新升级吗？", MsgBoxStyle.Exclamation Or MsgBoxStyle.YesNo, "系统提示") = vbNo Then
                 Exit Sub
             End If
             isExitThread = True '强制退出线程
             CurrThread.Join() '停止线程执行
             Call exitApp() '退出程序
         Catch ex As Exception
-            MsgBox("系统无法完成该操作，原因是：" & vbCrLf & ex.Message, 48, "系统提示")
+            MsgBox("系统无法完成该操作，原因是：" & vbCrLf & ex.Message, MsgBoxStyle.Exclamation, "系统提示")
         End Try
     End Sub
 
@@ -663,7 +663,7 @@ Public Class Frm_AutoUpdate
             CurrThread.Start() '开始下载
             btnCancel.Focus()
         Catch ex As Exception
-            MsgBox("系统无法完成该操作，原因是：" & vbCrLf & ex.Message, 48, "系统提示")
+            MsgBox("系统无法完成该操作，原因是：" & vbCrLf & ex.Message, MsgBoxStyle.Exclamation, "系统提示")
         End Try
     End Sub
 
@@ -677,7 +677,7 @@ Public Class Frm_AutoUpdate
         Try
             Dim app As System.Diagnostics.Process = System.Diagnostics.Process.GetCurrentProcess()
             If System.Diagnostics.Process.GetProcessesByName(app.ProcessName).Length > 1 Then
-                MsgBox("自动更新升级程序 已经运行了，无须再运行！！", 48, "系统提示")
+                MsgBox("自动更新升级程序 已经运行了，无须再运行！！", MsgBoxStyle.Exclamation, "系统提示")
                 exitApp()
                 Exit Sub
             End If
@@ -688,7 +688,7 @@ Public Class Frm_AutoUpdate
                 End If
             Next
         Catch ex As Exception
-            MsgBox("系统无法完成该操作，原因是：" & vbCrLf & ex.Message, 48, "系统提示")
+            MsgBox("系统无法完成该操作，原因是：" & vbCrLf & ex.Message, MsgBoxStyle.Exclamation, "系统提示")
         End Try
     End Sub
 
